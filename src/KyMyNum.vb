@@ -1253,7 +1253,7 @@ Public Class KyMyNum
                                     Replace(strComputerNam, "'", "''"),
                                     lSyainCd,
                                     Replace(strSousa, "'", "''"),
-                                    Date.Now.ToString("yyyy/M/d h:m:s"))
+                                    Date.Now.ToString("yyyy/M/d H:m:s"))
             Call MainConnection.ExecuteNonQuery(strSql)
 
         Catch ex As Exception
