@@ -532,6 +532,10 @@ Public Class KyMyNum
                 strFuyoFlg9 = 1
         End Select
 
+        If flg = True And str = "" Then     '自身は行があればよい（立てるFLGがない）
+            Return True
+        End If
+
         Try
 
             MainConnection.Open()
