@@ -1150,6 +1150,9 @@ Public Class KyMyNum
             Return False
 
         Else
+            strMyNum1 = ""      '復号化は後ろに足していく
+            strMyNum2 = ""
+            strMyNum3 = ""
             Call Decrypt(strMyNumer1, strMyNum1)      '復号化
             Call Decrypt(strMyNumer2, strMyNum2)      '復号化
             Call Decrypt(strMyNumer3, strMyNum3)      '復号化

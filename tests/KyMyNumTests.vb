@@ -68,8 +68,10 @@ Public Class KyMyNumTests
         Dim strNum1 As String = "", strNum2 As String = "", strNum3 As String = ""
         KyMyNum.MyNumWrite(intSyainSQ, 1001, KyMyNum.MyNumberKind.mine, "1234", "5678", "9012")
 
-        Assert.True(KyMyNum.MyNumRead(intSyainSQ, 1001, KyMyNum.MyNumberKind.mine, "Test", strNum1, strNum2, strNum3))
-        Assert.Equal("123456789012", strNum1 & strNum2 & strNum3)
+        For intTimes As Integer = 1 To 2     '同じ変数で読み直す
+            Assert.True(KyMyNum.MyNumRead(intSyainSQ, 1001, KyMyNum.MyNumberKind.mine, "Test", strNum1, strNum2, strNum3))
+            Assert.Equal("123456789012", strNum1 & strNum2 & strNum3)
+        Next
         Assert.Equal("Testから問合", Rows(_payroll, "SELECT * FROM SF004").Last()("操作内容"))
 
         Assert.False(KyMyNum.MyNumRead(intSyainSQ, 1001, KyMyNum.MyNumberKind.support1, "Test", strNum1, strNum2, strNum3))
