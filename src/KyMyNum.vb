@@ -385,7 +385,7 @@ Public Class KyMyNum
             End If
 
         Catch ex As Exception
-            Return False
+            Throw
         End Try
 
         Return True
