@@ -604,7 +604,7 @@ Public Class KyMyNum
             MainConnection.Open()
             MainConnection.BeginTransaction()
 
-            If iKbn = 0 Then    '削除する時
+            If iKbn = MyNumberKind.mine Then    '削除する時
                 strSql = String.Format("DELETE FROM SF005 WHERE 社員SQ = {0} ", lSyainSQ)
             Else
                 strSql = String.Format("UPDATE SF005 SET {0} = 0 WHERE 社員SQ = {1} ", str, lSyainSQ)
@@ -951,7 +951,7 @@ Public Class KyMyNum
                 End Select
 
 
-                If iKbn = 0 Then    '削除する時
+                If iKbn = MyNumberKind.mine Then    '削除する時
                     strSql = String.Format("DELETE FROM DbNum WHERE SQ = {0} ", intSyainSQ)
                 Else
                     strSql = String.Format("UPDATE DbNum SET {0} = '' , {1} = '' , {2} = '' WHERE SQ = {3} ",
