@@ -485,16 +485,16 @@ Public Class KyMyNum
         Dim flg As Boolean
         Dim str As String
 
-        Dim strHaiguFlg As Integer = 0
-        Dim strFuyoFlg1 As Integer = 0
-        Dim strFuyoFlg2 As Integer = 0
-        Dim strFuyoFlg3 As Integer = 0
-        Dim strFuyoFlg4 As Integer = 0
-        Dim strFuyoFlg5 As Integer = 0
-        Dim strFuyoFlg6 As Integer = 0
-        Dim strFuyoFlg7 As Integer = 0
-        Dim strFuyoFlg8 As Integer = 0
-        Dim strFuyoFlg9 As Integer = 0
+        Dim iHaiguFlg As Integer = 0
+        Dim iFuyoFlg1 As Integer = 0
+        Dim iFuyoFlg2 As Integer = 0
+        Dim iFuyoFlg3 As Integer = 0
+        Dim iFuyoFlg4 As Integer = 0
+        Dim iFuyoFlg5 As Integer = 0
+        Dim iFuyoFlg6 As Integer = 0
+        Dim iFuyoFlg7 As Integer = 0
+        Dim iFuyoFlg8 As Integer = 0
+        Dim iFuyoFlg9 As Integer = 0
 
         flg = Get_SF005(lSyainSQ)   '有無を確認
 
@@ -502,34 +502,34 @@ Public Class KyMyNum
         Select Case iKbn
             Case MyNumberKind.partner
                 str = "配偶者FLG"
-                strHaiguFlg = 1
+                iHaiguFlg = 1
             Case MyNumberKind.support1
                 str = "扶養FLG1"
-                strFuyoFlg1 = 1
+                iFuyoFlg1 = 1
             Case MyNumberKind.support2
                 str = "扶養FLG2"
-                strFuyoFlg2 = 1
+                iFuyoFlg2 = 1
             Case MyNumberKind.support3
                 str = "扶養FLG3"
-                strFuyoFlg3 = 1
+                iFuyoFlg3 = 1
             Case MyNumberKind.support4
                 str = "扶養FLG4"
-                strFuyoFlg4 = 1
+                iFuyoFlg4 = 1
             Case MyNumberKind.support5
                 str = "扶養FLG5"
-                strFuyoFlg5 = 1
+                iFuyoFlg5 = 1
             Case MyNumberKind.support6
                 str = "扶養FLG6"
-                strFuyoFlg6 = 1
+                iFuyoFlg6 = 1
             Case MyNumberKind.support7
                 str = "扶養FLG7"
-                strFuyoFlg7 = 1
+                iFuyoFlg7 = 1
             Case MyNumberKind.support8
                 str = "扶養FLG8"
-                strFuyoFlg8 = 1
+                iFuyoFlg8 = 1
             Case MyNumberKind.support9
                 str = "扶養FLG9"
-                strFuyoFlg9 = 1
+                iFuyoFlg9 = 1
         End Select
 
         If flg = True And str = "" Then     '自身は行があればよい（立てるFLGがない）
@@ -544,7 +544,7 @@ Public Class KyMyNum
                 strSql = String.Format("UPDATE SF005 SET {0} = 1 WHERE 社員SQ = {1} ", str, lSyainSQ)
 
             Else
-                strSql = String.Format("INSERT INTO SF005 VALUES({0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10}) ", lSyainSQ, strHaiguFlg, strFuyoFlg1, strFuyoFlg2, strFuyoFlg3, strFuyoFlg4, strFuyoFlg5, strFuyoFlg6, strFuyoFlg7, strFuyoFlg8, strFuyoFlg9)
+                strSql = String.Format("INSERT INTO SF005 VALUES({0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10}) ", lSyainSQ, iHaiguFlg, iFuyoFlg1, iFuyoFlg2, iFuyoFlg3, iFuyoFlg4, iFuyoFlg5, iFuyoFlg6, iFuyoFlg7, iFuyoFlg8, iFuyoFlg9)
             End If
             Call MainConnection.ExecuteNonQuery(strSql)
 
