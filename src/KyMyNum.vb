@@ -1203,7 +1203,7 @@ Public Class KyMyNum
     Public Shared Function WriteLog(ByVal lSyainCd As Integer, ByVal iKbn As Integer, ByVal iSyoriFlg As Integer, ByVal strCallName As String) As Boolean
 
         Dim strSql As String
-        Dim strComputerNam As String
+        Dim strComputerName As String
         Dim strSousa As String
 
         Dim strSou1 As String
@@ -1211,7 +1211,7 @@ Public Class KyMyNum
 
         WriteLog = True
 
-        strComputerNam = System.Environment.MachineName    '端末名
+        strComputerName = System.Environment.MachineName    '端末名
 
         strSou1 = ""
         Select Case iKbn
@@ -1257,7 +1257,7 @@ Public Class KyMyNum
             MainConnection.Open()
 
             strSql = String.Format("INSERT INTO SF004 VALUES('{0}',{1},'{2}','{3}') ",
-                                    Replace(strComputerNam, "'", "''"),
+                                    Replace(strComputerName, "'", "''"),
                                     lSyainCd,
                                     Replace(strSousa, "'", "''"),
                                     Date.Now.ToString("yyyy/M/d H:m:s"))
