@@ -1170,7 +1170,7 @@ Public Class KyMyNum
 
 #End Region
 
-#Region "identification_id書込み"
+#Region "識別ID書込み処理"
 
     Public Shared Function ShikiIdWrite(ByVal strShikiId As String) As Boolean
 
@@ -1185,7 +1185,7 @@ Public Class KyMyNum
 
 #End Region
 
-#Region "identification_id読込み"
+#Region "識別ID読込み処理"
 
     Public Shared Function ShikiIdRead(ByRef strShikiId As String) As Boolean
 
